@@ -73,6 +73,7 @@ End Class
 
 Public Class Arquitecto
     Property Nombre As String
+    Property Apellidos As String
     Property Direccion As String
     Property CodigoPostal As String
     Property Poblacion As String
@@ -84,6 +85,7 @@ End Class
 
 Public Class Promotor
     Property Nombre As String
+    Property Apellidos As String
 
     Property Promotor As String
 

@@ -1,0 +1,26 @@
+' Stand-in for DevExpress.Xpf.Core.DXSplashScreen and tsWPF.SplashScreenJalberen (WPF does not run
+' here): no window is shown, only the splash's state is kept. Show takes the window location as
+' Integer, so that no signature names a WPF type.
+Namespace DevExpress.Xpf.Core
+    Public NotInheritable Class DXSplashScreen
+        Private Shared Estado As String
+        Public Shared ReadOnly Property IsActive As Boolean
+
+        Public Shared Sub Show(Of T)(startupLocation As Integer)
+            _IsActive = True
+        End Sub
+
+        Public Shared Sub SetState(state As String)
+            Estado = state
+        End Sub
+
+        Public Shared Sub Close()
+            _IsActive = False
+        End Sub
+    End Class
+End Namespace
+
+Namespace tsWPF
+    Public Class SplashScreenJalberen
+    End Class
+End Namespace
