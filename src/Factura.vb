@@ -203,7 +203,7 @@ Public Class Factura
             ' The summary rate is the last nonzero of the three rates, so rate 3 beats rate 2,
             ' which beats rate 1. For example, rates 21, 10 and 0 give "10 %". When all three are
             ' zero it shows "0 %".
-            Dim pIVA As Double
+            Dim pIVA As Double = 0
             If fraEmi.PorcentajeIVA1 > 0 Then pIVA = fraEmi.PorcentajeIVA1
             If fraEmi.PorcentajeIVA2 > 0 Then pIVA = fraEmi.PorcentajeIVA2
             If fraEmi.PorcentajeIVA3 > 0 Then pIVA = fraEmi.PorcentajeIVA3
