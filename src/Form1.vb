@@ -50,9 +50,9 @@ Public Class Form1
                                                                                                                                                    Return r
                                                                                                                                                End Function)
 
-                    ' ToTable copies the matching rows into a new table with the same columns, so
-                    ' no match gives an empty table rather than an error.
-                    Dim dt = datarows.AsDataView.ToTable
+                    ' CopyToDataTable copies the matching rows into a new table with the same
+                    ' columns; with no match an empty copy of the table is used rather than an error.
+                    Dim dt = If(datarows.Any, datarows.CopyToDataTable, ds.Tables(NombreDS).Clone)
                     e.DataSources.Add(New ReportDataSource(ds.Tables.Item("TablasLineas").Rows(i)("NombreEnInforme").ToString(), dt))
                 Else
                     Dim r = ds.Tables.Item("TablasLineas").Rows(i)
