@@ -3,7 +3,6 @@
 ' in the file, as lines of a PDF.
 Imports System.IO
 Imports System.Text.RegularExpressions
-Imports System.Xml.Linq
 
 Namespace Microsoft.Reporting.WinForms
     Public Class ReportDataSource

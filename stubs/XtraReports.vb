@@ -5,7 +5,6 @@
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Text.RegularExpressions
-Imports System.Xml.Linq
 Imports DevExpress.DataAccess.ObjectBinding
 Imports DevExpress.Drawing
 Imports DevExpress.XtraReports.Parameters
