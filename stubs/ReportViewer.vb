@@ -46,8 +46,6 @@ Namespace Microsoft.Reporting.WinForms
         Public Function Render(format As String, deviceInfo As String, ByRef mimeType As String, ByRef encoding As String, ByRef fileNameExtension As String, ByRef streams As String(), ByRef warnings As String()) As Byte()
             Dim Lineas As New List(Of String)
             Informe(ReportPath, DataSources, Parametros, Lineas)
-            mimeType = "application/pdf"
-            fileNameExtension = "pdf"
             Return Comun.Pdf(Lineas)
         End Function
 

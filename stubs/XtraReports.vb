@@ -31,7 +31,6 @@ Namespace DevExpress.XtraReports.UI
                 If El.Parent.Name.LocalName = "Parameters" Then Informe.Parameters.Add(New Parameter With {.Name = El.Attribute("Name").Value})
                 If Not Tipo.EndsWith("Band") Then Continue For
                 Dim Banda = If(Tipo = "DetailBand", New DetailBand, New Band)
-                Banda.Name = El.Attribute("Name")?.Value
                 For Each Etiqueta In El.Descendants().Where(Function(x) x.Attribute("ControlType")?.Value = "XRLabel")
                     Dim Enlace = Etiqueta.Descendants().FirstOrDefault(Function(x) x.Attribute("PropertyName")?.Value = "Text")
                     Banda.Textos.Add(If(Enlace?.Attribute("Expression")?.Value, If(Etiqueta.Attribute("Text")?.Value, "")))
