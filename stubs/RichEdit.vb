@@ -57,8 +57,9 @@ Namespace DevExpress.XtraRichEdit
 
         Private Shared Function Fusiona(El As OpenXmlElement, Registro As Object) As OpenXmlElement
             For Each Campo In El.Descendants(Of SimpleField).ToList()
-                If Nombre(Campo.Instruction.Value) Is Nothing Then Continue For
-                Campo.InsertBeforeSelf(New Run(New Text(Valor(Registro, Nombre(Campo.Instruction.Value)))))
+                Dim Propiedad = Nombre(Campo.Instruction.Value)
+                If Propiedad Is Nothing Then Continue For
+                Campo.InsertBeforeSelf(New Run(New Text(Valor(Registro, Propiedad))))
                 Campo.Remove()
             Next
             ' A complex field runs from its "begin" field character to its "end"; its first run keeps the value.
