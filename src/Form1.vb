@@ -105,7 +105,8 @@ Public Class Informes
                 ' flush array to the stream
                 sw.Flush()
 
-                ' load the report from the stream
+                ' rewind and load the report from the stream
+                sw.BaseStream.Seek(0, SeekOrigin.Begin)
                 Documento = DevExpress.XtraReports.UI.XtraReport.FromStream(sw.BaseStream, True)
             End Using
             Dim RP As Parameter
@@ -140,7 +141,8 @@ Public Class Informes
                 ' flush array to the stream
                 sw.Flush()
 
-                ' load the report from the stream
+                ' rewind and load the report from the stream
+                sw.BaseStream.Seek(0, SeekOrigin.Begin)
                 Documento = DevExpress.XtraReports.UI.XtraReport.FromStream(sw.BaseStream, True)
             End Using
             Dim RP As Parameter

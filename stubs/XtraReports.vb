@@ -25,7 +25,6 @@ Namespace DevExpress.XtraReports.UI
         ''' <summary>Reads the layout XML from the start of the stream: its parameters (by Name) and its bands (ControlType ending in Band) with their labels.</summary>
         Public Shared Function FromStream(stream As Stream, loadState As Boolean) As XtraReport
             Dim Informe As New XtraReport
-            stream.Position = 0
             For Each El In XElement.Load(stream).Descendants()
                 Dim Tipo = If(El.Attribute("ControlType")?.Value, "")
                 If El.Parent.Name.LocalName = "Parameters" Then Informe.Parameters.Add(New Parameter With {.Name = El.Attribute("Name").Value})
