@@ -32,9 +32,8 @@ Public Class Reclamacion
                         ' Columns map to properties by exact name. A column with no matching
                         ' property is skipped.
                         If item.GetType.GetProperties().Any(Function(x) x.Name = Prop) Then
-                            ' SetValue does no conversion, so a null or non-string cell throws.
-                            ' The exception is swallowed and the property stays Nothing.
-                            item.GetType.GetProperty(Prop).SetValue(item, row(Prop))
+                            ' Every cell is set as text, so an empty cell gives an empty string.
+                            item.GetType.GetProperty(Prop).SetValue(item, row(Prop).ToString)
                         End If
                     Catch ex As Exception
                     End Try
@@ -48,7 +47,7 @@ Public Class Reclamacion
                         Try
                             Dim Prop As String = columna.ColumnName
                             If det.GetType.GetProperties().Any(Function(x) x.Name = Prop) Then
-                                det.GetType.GetProperty(Prop).SetValue(det, desglose(Prop))
+                                det.GetType.GetProperty(Prop).SetValue(det, desglose(Prop).ToString)
                             End If
                         Catch ex As Exception
                         End Try

@@ -83,15 +83,17 @@ Public Class FacturaTests
     Public Sub RellenaDatosReclamacionUneLosRecibosPorCIF()
         Dim ds As New DataSet
         Dim Cabecera = Tabla(ds, "Cabecera", "Nombre,CIF,SinPropiedad", {"Ana", "O'Brien", "x"}, {DBNull.Value, "B2", "y"})
-        Tabla(ds, "Recibos", "Concepto,Importe,CIF", {"Cuota 1", "10", "O'Brien"}, {"Cuota 2", "20", "B2"}, {"Cuota 3", "30", "O'Brien"})
+        Cabecera.Columns.Add("Total", GetType(Integer))
+        Cabecera.Rows(0)("Total") = 40
+        Tabla(ds, "Recibos", "Concepto,Importe,CIF,Causa", {"Cuota 1", "10", "O'Brien"}, {"Cuota 2", "20", "B2"}, {"Cuota 3", "30", "O'Brien"})
 
         Dim l = Reclamacion.RellenaDatosReclamacion(ds)
 
         Assert.Equal({"O'Brien", "B2"}, l.Select(Function(r) r.CIF))
-        Assert.Equal("Ana", l(0).Nombre)
-        Assert.Null(l(1).Nombre)
+        Assert.Equal({"Ana", ""}, l.Select(Function(r) r.Nombre))
+        Assert.Equal({"40", ""}, l.Select(Function(r) r.Total))
         Assert.Equal({"Cuota 1", "Cuota 3"}, l(0).Desgloses.Select(Function(d) d.Concepto))
-        Assert.Equal("20", Assert.Single(l(1).Desgloses).Importe)
+        Assert.Equal({"20", ""}, {Assert.Single(l(1).Desgloses).Importe, l(1).Desgloses(0).Causa})
     End Sub
 
     <Fact>
