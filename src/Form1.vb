@@ -12,6 +12,7 @@ Public Class Form1
         ' The XML must contain TablasCabecera (NombreEnInforme, NombreEnDs), Parametros (Nombre,
         ' Valor) and TablasLineas (NombreSubInforme, NombreEnDs, NombreEnInforme), plus every
         ' table those rows name.
+        ds.Clear()
         ds.ReadXml(Fichero)
         Dim p As List(Of ReportParameter) = New List(Of ReportParameter)()
         ' Subreports get their data only through this event, so it must be hooked before Render
