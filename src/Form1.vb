@@ -172,20 +172,21 @@ Public Class Informes
         Try
             If MostrarProgreso Then DevExpress.Xpf.Core.DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(Windows.WindowStartupLocation.CenterScreen)
             If MostrarProgreso Then DevExpress.Xpf.Core.DXSplashScreen.SetState("Fusionando datos ...")
-            Dim doc = New DevExpress.XtraRichEdit.RichEditDocumentServer
-            doc.LoadDocument(New MemoryStream(Plantilla), DevExpress.XtraRichEdit.DocumentFormat.OpenXml)
+            Using doc = New DevExpress.XtraRichEdit.RichEditDocumentServer
+                doc.LoadDocument(New MemoryStream(Plantilla), DevExpress.XtraRichEdit.DocumentFormat.OpenXml)
 
-            Dim mergeOptions As DevExpress.XtraRichEdit.API.Native.MailMergeOptions = doc.CreateMailMergeOptions
-            mergeOptions.DataSource = Datos
-            ' Each data record is merged into its own new section of the output document.
-            mergeOptions.MergeMode = DevExpress.XtraRichEdit.API.Native.MergeMode.NewSection
-            doc.Options.MailMerge.DataSource = Datos
+                Dim mergeOptions As DevExpress.XtraRichEdit.API.Native.MailMergeOptions = doc.CreateMailMergeOptions
+                mergeOptions.DataSource = Datos
+                ' Each data record is merged into its own new section of the output document.
+                mergeOptions.MergeMode = DevExpress.XtraRichEdit.API.Native.MergeMode.NewSection
+                doc.Options.MailMerge.DataSource = Datos
 
-            Dim Mstr As New MemoryStream
-            doc.MailMerge(mergeOptions, Mstr, DevExpress.XtraRichEdit.DocumentFormat.OpenXml)
+                Dim Mstr As New MemoryStream
+                doc.MailMerge(mergeOptions, Mstr, DevExpress.XtraRichEdit.DocumentFormat.OpenXml)
 
-            ' Left positioned at the end; FusionaPlantillaENPDF seeks back before loading it.
-            Return Mstr
+                ' Left positioned at the end; FusionaPlantillaENPDF seeks back before loading it.
+                Return Mstr
+            End Using
 
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
@@ -206,15 +207,16 @@ Public Class Informes
             If MostrarProgreso Then DevExpress.Xpf.Core.DXSplashScreen.Show(Of tsWPF.SplashScreenJalberen)(Windows.WindowStartupLocation.CenterScreen)
             If MostrarProgreso Then DevExpress.Xpf.Core.DXSplashScreen.SetState("Generando PDF ...")
             MmsDataFusionado.Seek(0, SeekOrigin.Begin)
-            Dim doc = New DevExpress.XtraRichEdit.RichEditDocumentServer
-            doc.LoadDocument(MmsDataFusionado, DevExpress.XtraRichEdit.DocumentFormat.OpenXml)
-            ' The splash is closed before the export, so the export itself shows no progress.
-            If MostrarProgreso Then DevExpress.Xpf.Core.DXSplashScreen.Close()
+            Using doc = New DevExpress.XtraRichEdit.RichEditDocumentServer
+                doc.LoadDocument(MmsDataFusionado, DevExpress.XtraRichEdit.DocumentFormat.OpenXml)
+                ' The splash is closed before the export, so the export itself shows no progress.
+                If MostrarProgreso Then DevExpress.Xpf.Core.DXSplashScreen.Close()
 
-            Dim Pdf As New MemoryStream
-            doc.ExportToPdf(Pdf)
-            ' ToArray copies the whole buffer whatever the stream position is.
-            Return Pdf.ToArray
+                Dim Pdf As New MemoryStream
+                doc.ExportToPdf(Pdf)
+                ' ToArray copies the whole buffer whatever the stream position is.
+                Return Pdf.ToArray
+            End Using
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
         Finally

@@ -19,6 +19,7 @@ Namespace DevExpress.XtraRichEdit
     End Class
 
     Public Class RichEditDocumentServer
+        Implements IDisposable
         Private Contenido As Byte()
         Public ReadOnly Property Options As New RichEditDocumentServerOptions
 
@@ -91,6 +92,10 @@ Namespace DevExpress.XtraRichEdit
                 Dim Bytes = Comun.Pdf(Docx.MainDocumentPart.Document.Body.Descendants(Of Paragraph).Select(Function(p) p.InnerText))
                 stream.Write(Bytes, 0, Bytes.Length)
             End Using
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Contenido = Nothing
         End Sub
     End Class
 End Namespace
