@@ -22,7 +22,7 @@ Namespace DevExpress.XtraReports.UI
         Public Property Version As String
         Private ReadOnly Documento As New List(Of String)
 
-        ''' <summary>Reads the layout XML from the start of the stream: its parameters (by Name) and its bands (ControlType ending in Band) with their labels.</summary>
+        ''' <summary>Reads the layout XML from the stream's current position: its parameters (by Name) and its bands (ControlType ending in Band) with their labels.</summary>
         Public Shared Function FromStream(stream As Stream, loadState As Boolean) As XtraReport
             Dim Informe As New XtraReport
             For Each El In XElement.Load(stream).Descendants()
