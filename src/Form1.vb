@@ -47,9 +47,7 @@ Public Class Form1
                     Dim Expediente = e.Parameters.Item(0).Values(0)
                     Dim NombreDS = ds.Tables.Item("TablasLineas").Rows(i)("NombreEnDs").ToString
                     'Debemos de hacer un filtro
-                    Dim datarows = ds.Tables(NombreDS).AsEnumerable().Where(Function(r) r.Field(Of String)("Expediente") = Expediente).Select(Function(r)
-                                                                                                                                                   Return r
-                                                                                                                                               End Function)
+                    Dim datarows = ds.Tables(NombreDS).AsEnumerable().Where(Function(r) r.Field(Of String)("Expediente") = Expediente)
 
                     ' CopyToDataTable copies the matching rows into a new table with the same
                     ' columns; with no match an empty copy of the table is used rather than an error.
