@@ -207,7 +207,7 @@ Public Class Factura
             If fraEmi.PorcentajeIVA1 > 0 Then pIVA = fraEmi.PorcentajeIVA1
             If fraEmi.PorcentajeIVA2 > 0 Then pIVA = fraEmi.PorcentajeIVA2
             If fraEmi.PorcentajeIVA3 > 0 Then pIVA = fraEmi.PorcentajeIVA3
-            ls.IVA = (pIVA).ToString("N0") + " %"
+            ls.IVA = pIVA.ToString("N0") + " %"
 
             ls.IVA1 = fraEmi.PorcentajeIVA1.ToString("N0")
             ls.IVA2 = fraEmi.PorcentajeIVA2.ToString("N0")
