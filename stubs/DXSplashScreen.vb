@@ -1,9 +1,8 @@
 ' Stand-in for DevExpress.Xpf.Core.DXSplashScreen and tsWPF.SplashScreenJalberen (WPF does not run
-' here): no window is shown, only the splash's state is kept. Show takes the window location as
+' here): no window is shown, only whether the splash is active is kept. Show takes the window location as
 ' Integer, so that no signature names a WPF type.
 Namespace DevExpress.Xpf.Core
     Public NotInheritable Class DXSplashScreen
-        Private Shared Estado As String
         Public Shared ReadOnly Property IsActive As Boolean
 
         Public Shared Sub Show(Of T)(startupLocation As Integer)
@@ -11,7 +10,6 @@ Namespace DevExpress.Xpf.Core
         End Sub
 
         Public Shared Sub SetState(state As String)
-            Estado = state
         End Sub
 
         Public Shared Sub Close()
